@@ -54,6 +54,9 @@ Module Program1
             MsgBox("Software nicht mehr aktuell - gerne melden Sie sich für ein Update bei www.jalvilin.example unter 0049 123 4567890")
             Exit Sub
         End If
+        Main3(FN, args)
+    End Sub
+    Public Sub Main3(ByVal FN As String, ByVal args() As String)
         Dim FP As String = Path.GetDirectoryName(Application.ExecutablePath)
         ' The report is only looked for next to the executable, never beside the tool table.
         If My.Computer.FileSystem().FileExists(FP & "\" & "HDH.rpt") Then
