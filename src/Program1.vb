@@ -228,6 +228,7 @@ Module Program1
                 Else
                     If args.Length = 2 Then
                         rReportDocument.Load(args(1))
+                        rReportDocument.SetDataSource(DT0)
                     End If
                     frmRep.Text = System.IO.Path.GetFileName(FN)
                 End If

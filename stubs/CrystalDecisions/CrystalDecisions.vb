@@ -5,9 +5,11 @@ Namespace CrystalDecisions.CrystalReports.Engine
         Friend FileName As String
         Friend DataSource As DataTable
 
+        ' A newly loaded report has no data until SetDataSource is called again.
         Public Sub Load(ByVal filename As String)
             If Not File.Exists(filename) Then Throw New FileNotFoundException("Report not found: " & filename, filename)
             Me.FileName = filename
+            DataSource = Nothing
         End Sub
 
         Public Sub SetDataSource(ByVal dataSet As DataTable)
