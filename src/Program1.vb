@@ -196,11 +196,9 @@ Module Program1
                     ' The picture is stored as BMP bytes in the Byte() column ToolPic. A type with
                     ' no image leaves ToolPic empty.
                     tImage.Save(imageStream, System.Drawing.Imaging.ImageFormat.Bmp)
-                    Dim br As New BinaryReader(imageStream)
                     Dim imageBytes() As Byte = imageStream.ToArray()
 
                     tRow("ToolPic") = imageBytes
-                    br.Close()
                 End If
                 'Now add the new row to the datatable
                 DT0.Rows.Add(tRow)
