@@ -12,8 +12,8 @@ Namespace CrystalDecisions.CrystalReports.Engine
             DataSource = Nothing
         End Sub
 
-        Public Sub SetDataSource(ByVal dataSet As DataTable)
-            DataSource = dataSet
+        Public Sub SetDataSource(ByVal dataTable As DataTable)
+            DataSource = dataTable
         End Sub
     End Class
 End Namespace
